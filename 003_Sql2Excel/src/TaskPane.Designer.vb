@@ -27,6 +27,8 @@ Partial Class TaskPane
         Me.MainTab = New System.Windows.Forms.TabPage
         Me.cmdCopyScript = New System.Windows.Forms.Button
         Me.cmdSaveFileAsUnique = New System.Windows.Forms.Button
+        Me.cmdSaveAsCsv = New System.Windows.Forms.Button
+        Me.cmdForgetSqlServerName = New System.Windows.Forms.Button
         Me.TableLayoutPanel2 = New System.Windows.Forms.TableLayoutPanel
         Me.cmdMakePivot = New System.Windows.Forms.Button
         Me.cmdMakeTable = New System.Windows.Forms.Button
@@ -52,6 +54,8 @@ Partial Class TaskPane
         '
         Me.MainTab.Controls.Add(Me.cmdCopyScript)
         Me.MainTab.Controls.Add(Me.cmdSaveFileAsUnique)
+        Me.MainTab.Controls.Add(Me.cmdSaveAsCsv)
+        Me.MainTab.Controls.Add(Me.cmdForgetSqlServerName)
         Me.MainTab.Controls.Add(Me.TableLayoutPanel2)
         Me.MainTab.Controls.Add(Me.sqlCommandText)
         Me.MainTab.Location = New System.Drawing.Point(4, 22)
@@ -82,6 +86,27 @@ Partial Class TaskPane
         Me.cmdSaveFileAsUnique.TabIndex = 2
         Me.cmdSaveFileAsUnique.Text = "Save as Unique File"
         Me.cmdSaveFileAsUnique.UseVisualStyleBackColor = True
+        '
+        'cmdSaveAsCsv
+        '
+        Me.cmdSaveAsCsv.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdSaveAsCsv.Location = New System.Drawing.Point(131, 302)
+        Me.cmdSaveAsCsv.Name = "cmdSaveAsCsv"
+        Me.cmdSaveAsCsv.Size = New System.Drawing.Size(79, 23)
+        Me.cmdSaveAsCsv.TabIndex = 5
+        Me.cmdSaveAsCsv.Text = "Save as CSV"
+        Me.cmdSaveAsCsv.UseVisualStyleBackColor = True
+        '
+        'cmdForgetSqlServerName
+        '
+        Me.cmdForgetSqlServerName.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdForgetSqlServerName.Location = New System.Drawing.Point(6, 302)
+        Me.cmdForgetSqlServerName.Name = "cmdForgetSqlServerName"
+        Me.cmdForgetSqlServerName.Size = New System.Drawing.Size(119, 23)
+        Me.cmdForgetSqlServerName.TabIndex = 4
+        Me.cmdForgetSqlServerName.Text = "Forget SQL Server name"
+        Me.cmdForgetSqlServerName.UseVisualStyleBackColor = True
         '
         'TableLayoutPanel2
         '
@@ -126,7 +151,7 @@ Partial Class TaskPane
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.sqlCommandText.Location = New System.Drawing.Point(6, 44)
         Me.sqlCommandText.Name = "sqlCommandText"
-        Me.sqlCommandText.Size = New System.Drawing.Size(207, 281)
+        Me.sqlCommandText.Size = New System.Drawing.Size(207, 252)
         Me.sqlCommandText.TabIndex = 0
         Me.sqlCommandText.Text = ""
         '
@@ -151,5 +176,7 @@ Partial Class TaskPane
     Friend WithEvents sqlCommandText As System.Windows.Forms.RichTextBox
     Friend WithEvents cmdSaveFileAsUnique As System.Windows.Forms.Button
     Friend WithEvents cmdCopyScript As System.Windows.Forms.Button
+    Friend WithEvents cmdSaveAsCsv As System.Windows.Forms.Button
+    Friend WithEvents cmdForgetSqlServerName As System.Windows.Forms.Button
 End Class
 End Namespace

@@ -2,13 +2,15 @@ Namespace Sql2Excel
 Public Class TaskPane
 
     ''' <summary>
-    ''' Handlers of MakePivot and MakeTable get the query text as sender, a String; for SaveAsUnique
-    ''' and CopyScript sender is Nothing. e is always Nothing.
+    ''' Handlers of MakePivot and MakeTable get the query text as sender, a String; for SaveAsUnique,
+    ''' CopyScript, SaveAsCsv and ForgetSqlServerName sender is Nothing. e is always Nothing.
     ''' </summary>
     Public Event MakePivot As EventHandler
     Public Event MakeTable As EventHandler
     Public Event SaveAsUnique As EventHandler
     Public Event CopyScript As EventHandler
+    Public Event SaveAsCsv As EventHandler
+    Public Event ForgetSqlServerName As EventHandler
 
 
     Private Sub cmdMakePivot_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdMakePivot.Click
@@ -25,6 +27,14 @@ Public Class TaskPane
 
     Private Sub cmdCopyScript_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCopyScript.Click
         RaiseEvent CopyScript(Nothing, Nothing)
+    End Sub
+
+    Private Sub cmdSaveAsCsv_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSaveAsCsv.Click
+        RaiseEvent SaveAsCsv(Nothing, Nothing)
+    End Sub
+
+    Private Sub cmdForgetSqlServerName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdForgetSqlServerName.Click
+        RaiseEvent ForgetSqlServerName(Nothing, Nothing)
     End Sub
 
 End Class

@@ -41,6 +41,11 @@ Partial Public NotInheritable Class ThisAddIn
         End If
     End Sub
 
+    Private Sub ThisAddIn_Startup() Handles Me.Startup
+        AddHandler Application.WorkbookOpen, AddressOf WorkbookOpen
+        AddHandler Application.WindowActivate, AddressOf WindowActivate
+    End Sub
+
     Private Shadows Sub WorkbookOpen(wb As Excel.Workbook)
         For Each wn As Excel.Window In wb.Windows
             InitCtp(wn)
@@ -80,11 +85,11 @@ Partial Public NotInheritable Class ThisAddIn
     ''' The pane passes the query text as the sender.
     ''' </summary>
     Private Sub tp_MakeTable(sender As Object, e As EventArgs)
-        ExcelHelper.FillList(Me.TheActiveWorksheet, CStr(sender))
+        Call New ExcelHelper().FillList(Me.TheActiveWorksheet, CStr(sender))
     End Sub
 
     Private Sub tp_MakePivot(sender As Object, e As EventArgs)
-        ExcelHelper.fillPivot(Me.TheActiveWorkbook, CStr(sender))
+        Call New ExcelHelper().fillPivot(Me.TheActiveWorkbook, CStr(sender))
     End Sub
 
     Private Sub tp_SaveAsUnique(sender As Object, e As EventArgs)
@@ -103,12 +108,12 @@ Partial Public NotInheritable Class ThisAddIn
 
     Private Sub tp_CopyScript(sender As Object, e As EventArgs)
         Dim rng As Excel.Range = Me.Application.Selection
-        Dim s As String = ExcelToSql.Script(rng)
+        Dim s As String = New ExcelToSql(rng).Script
         My.Computer.Clipboard.SetText(s)
     End Sub
 
     Private Sub tp_ForgetSqlServerName(sender As Object, e As EventArgs)
-        My.Settings.Properties("ConnectionString").DefaultValue = String.Empty
+        My.Settings.ConnectionString = String.Empty
         My.Settings.Save()
     End Sub
 End Class
