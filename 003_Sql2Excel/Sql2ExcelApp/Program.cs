@@ -1,0 +1,22 @@
+using System;
+using System.Runtime.Remoting.Metadata.W3cXsd2001;
+using System.Windows.Forms;
+
+namespace Sql2Excel
+{
+    static class Program
+    {
+        /// <summary>
+        /// The main entry point for the application.
+        /// </summary>
+        [STAThread]
+        static void Main()
+        {
+            // Visual styles must be enabled before any form is created, so this stays ahead of
+            // Application.Run.
+            Application.EnableVisualStyles();
+            Application.SetCompatibleTextRenderingDefault(false);
+            Application.Run(new MainForm());
+        }
+    }
+}
