@@ -41,7 +41,7 @@ namespace Microsoft.Office.Interop.Excel
         public event WindowActivateEventHandler WindowActivate;
 
         /// <summary>Opens a CSV file as a new active workbook named after it.</summary>
-        public Workbook Open(string path)
+        internal Workbook Open(string path)
         {
             var wb = Workbooks.Add(Path.GetFileName(path), Path.GetFileNameWithoutExtension(path));
             var lines = File.ReadAllLines(path);
@@ -91,7 +91,7 @@ namespace Microsoft.Office.Interop.Excel
         {
             Application = app;
             Name = name;
-            ActiveSheet = new Worksheet(this, sheetName);
+            ActiveSheet = new Worksheet(sheetName);
             Windows = new List<Window> { new Window(this) };
         }
 
@@ -120,12 +120,12 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public int Hwnd { get; } = nextHwnd++;
-        public Workbook Workbook { get; }
+        internal Workbook Workbook { get; }
         public object Selection => SelectedRange();
         internal Func<Range> SelectedRange { get; set; }
         internal bool IsClosed { get; private set; }
 
-        public void Close()
+        internal void Close()
         {
             IsClosed = true;
             Workbook.Windows.Remove(this);
@@ -138,15 +138,13 @@ namespace Microsoft.Office.Interop.Excel
     {
         readonly Dictionary<(int Row, int Column), object> cells = new Dictionary<(int, int), object>();
 
-        internal Worksheet(Workbook wb, string name)
+        internal Worksheet(string name)
         {
-            Parent = wb;
             Name = name;
             ListObjects = new ListObjects(this);
             QueryTables = new QueryTables();
         }
 
-        public Workbook Parent { get; }
         public string Name { get; set; }
         public ListObjects ListObjects { get; }
         public QueryTables QueryTables { get; }
@@ -190,9 +188,9 @@ namespace Microsoft.Office.Interop.Excel
             columnCount = columns;
         }
 
-        public Worksheet Worksheet { get; }
-        public int Row { get; }
-        public int Column { get; }
+        internal Worksheet Worksheet { get; }
+        internal int Row { get; }
+        internal int Column { get; }
         public Range Cells => this;
         public Ranges Columns => new Ranges(Enumerable.Range(1, columnCount).Select(c => new Range(Worksheet, Row, Column + c - 1, rowCount)));
         public Ranges Areas => new Ranges(new[] { this });

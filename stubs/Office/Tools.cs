@@ -103,7 +103,7 @@ namespace Microsoft.Office.Tools
         }
 
         internal Interop.Excel.Window BoundWindow { get; }
-        public UserControl Control { get; }
+        internal UserControl Control { get; }
         public string Title => Valid(title);
         public object Window => Valid(BoundWindow);
 
