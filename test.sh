@@ -16,4 +16,4 @@ dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$data" &
 server=$!
 trap 'kill $server; rm -rf "$data"' EXIT
 for _ in $(seq 100); do (: </dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
-MONO_IOMAP=all xvfb-run -a dotnet test Sql2Excel.slnx --no-build --blame-hang-timeout 5m
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" dotnet test Sql2Excel.slnx --no-build --blame-hang-timeout 5m

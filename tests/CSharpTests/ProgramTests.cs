@@ -6,6 +6,9 @@ using System.Windows.Forms;
 using SqlMgmt.Common;
 using Xunit;
 
+// Windows Forms under Mono takes one test at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Sql2Excel
 {
     /// <summary>

@@ -1,4 +1,8 @@
 Imports System.Windows.Forms
+Imports Xunit
+
+' Windows Forms under Mono takes one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Answers the modal dialogs that an action opens, as a user would: types the next answer into the
