@@ -19,6 +19,8 @@ namespace Microsoft.Office.Tools
         [STAThread]
         static void Main(string[] args)
         {
+            // As Office does, an error that an add-in leaves unhandled is shown, and Excel goes on.
+            System.Windows.Forms.Application.ThreadException += (s, e) => MessageBox.Show(e.Exception.Message);
             Start(Assembly.LoadFrom(args[0]), args.Skip(1).ToArray());
             System.Windows.Forms.Application.Run();
         }
