@@ -33,7 +33,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public Workbooks Workbooks { get; }
-        public Window ActiveWindow { get; private set; }
+        public Window ActiveWindow { get; internal set; }
         public Workbook ActiveWorkbook => ActiveWindow?.Workbook;
         public object Selection => ActiveWindow?.Selection;
 
@@ -60,13 +60,6 @@ namespace Microsoft.Office.Interop.Excel
             ActiveWindow = wn;
             WindowActivate?.Invoke(wn.Workbook, wn);
         }
-
-        internal void Closed(Window wn)
-        {
-            if (ActiveWindow == wn) ActiveWindow = Workbooks.SelectMany(wb => wb.Windows).FirstOrDefault();
-        }
-
-        internal void Activated(Window wn) => ActiveWindow = wn;
     }
 
     public class Workbooks : List<Workbook>
@@ -80,7 +73,7 @@ namespace Microsoft.Office.Interop.Excel
         {
             var wb = new Workbook(app, name, sheetName);
             base.Add(wb);
-            app.Activated(wb.Windows[0]);
+            app.ActiveWindow = wb.Windows[0];
             return wb;
         }
     }
@@ -129,8 +122,9 @@ namespace Microsoft.Office.Interop.Excel
         {
             IsClosed = true;
             Workbook.Windows.Remove(this);
-            if (Workbook.Windows.Count == 0) Workbook.Application.Workbooks.Remove(Workbook);
-            Workbook.Application.Closed(this);
+            var app = Workbook.Application;
+            if (Workbook.Windows.Count == 0) app.Workbooks.Remove(Workbook);
+            if (app.ActiveWindow == this) app.ActiveWindow = app.Workbooks.SelectMany(wb => wb.Windows).FirstOrDefault();
         }
     }
 

@@ -79,7 +79,6 @@ namespace Microsoft.Office.Tools
         {
             var pane = new CustomTaskPane(control, title, app.ActiveWindow, () => Changed?.Invoke());
             Add(pane);
-            Changed?.Invoke();
             return pane;
         }
 
