@@ -139,7 +139,7 @@ namespace Microsoft.Office.Interop.Excel
             QueryTables = new QueryTables();
         }
 
-        public string Name { get; set; }
+        public string Name { get; }
         public ListObjects ListObjects { get; }
         public QueryTables QueryTables { get; }
         internal event Action Changed;
