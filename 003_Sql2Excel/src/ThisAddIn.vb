@@ -36,7 +36,7 @@ Partial Public NotInheritable Class ThisAddIn
             AddHandler tp.SaveAsUnique, AddressOf tp_SaveAsUnique
             AddHandler tp.SaveAsCsv, AddressOf tp_SaveAsCsv
             AddHandler tp.ForgetSqlServerName, AddressOf tp_ForgetSqlServerName
-            cpt = Me.CustomTaskPanes.Add(tp, "SQL To Excel Task Pane")
+            cpt = Me.CustomTaskPanes.Add(tp, "SQL To Excel Task Pane", wn)
             cpt.Visible = True
         End If
     End Sub

@@ -70,14 +70,12 @@ namespace Microsoft.Office.Tools
 
     public class CustomTaskPaneCollection : List<CustomTaskPane>, IDisposable
     {
-        readonly Interop.Excel.Application app;
-        internal CustomTaskPaneCollection(Interop.Excel.Application app) => this.app = app;
         internal event Action Changed;
 
-        /// <summary>Adds a pane bound to the active window.</summary>
-        public CustomTaskPane Add(UserControl control, string title)
+        /// <summary>Adds a pane bound to the given window.</summary>
+        public CustomTaskPane Add(UserControl control, string title, object window)
         {
-            var pane = new CustomTaskPane(control, title, app.ActiveWindow, () => Changed?.Invoke());
+            var pane = new CustomTaskPane(control, title, (Interop.Excel.Window)window, () => Changed?.Invoke());
             Add(pane);
             return pane;
         }
@@ -140,7 +138,7 @@ namespace Microsoft.Office.Tools.Excel
         internal CustomTaskPaneCollection TaskPanes { get; private set; }
 
         public CustomTaskPaneCollection CreateCustomTaskPaneCollection(object host, object container, string name, string identifier, object owner) =>
-            TaskPanes = new CustomTaskPaneCollection(Application);
+            TaskPanes = new CustomTaskPaneCollection();
 
         public SmartTagCollection CreateSmartTagCollection(object host, object container, string name, string identifier, object owner) =>
             new SmartTagCollection();
