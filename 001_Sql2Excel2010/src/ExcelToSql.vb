@@ -100,7 +100,8 @@ Public Class ExcelToSql
 		If Not isInteger Then
 			For row As Integer = 2 To dataArray.GetUpperBound(0)
 				Dim cellValue As Double
-				If Not Double.TryParse(dataArray(row, columnNumber), cellValue) Then
+				' No group separators, so that a date such as 02.01.2024 is no number where "." groups digits.
+				If Not Double.TryParse(dataArray(row, columnNumber), Globalization.NumberStyles.Float, Nothing, cellValue) Then
 					If dataArray(row, columnNumber) IsNot Nothing Then
 						isFloat = False
 						Exit For
@@ -213,10 +214,12 @@ Public Class ExcelToSql
 							If _dt.Rows(r)(c).ToString().ToUpper() = "NULL" Then
 								sb.Append("NULL")
 							Else
-								sb.Append(quoteMe(_dt.Rows(r)(c)))
+								' Dates go as yyyy-mm-ddThh:mm:ss, which SQL Server reads alike in every language.
+								sb.Append(quoteMe(If(TypeOf _dt.Rows(r)(c) Is Date, CDate(_dt.Rows(r)(c)).ToString("s"), _dt.Rows(r)(c))))
 							End If
 						Else
-							sb.Append(_dt.Rows(r)(c))
+							' Numbers take a decimal point whatever the machine's culture.
+							sb.Append(Convert.ToString(_dt.Rows(r)(c), Globalization.CultureInfo.InvariantCulture))
 						End If
 						If c <> (cols - 1) Then
 							sb.Append(",")

@@ -37,4 +37,17 @@ Public Class ExcelToSqlTests
                       " insert #t1 values (NULL,NULL)",
                       "select * from #t1"}, lines)
     End Sub
+
+    <Fact>
+    Public Sub NumbersAndDatesAreWrittenAlikeInEveryCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim table As DataTable = Nothing, lines As String() = Nothing
+            Assert.Empty(Answer(Sub() lines = Script(New Object(,) {{"f", "d"}, {2.5, New Date(2024, 1, 2)}}, table).Split({vbCrLf}, StringSplitOptions.None)))
+            Assert.Equal(" insert #t1 values (2.5,'2024-01-02T00:00:00')", lines(1))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class
