@@ -178,15 +178,18 @@ Public Class ExcelToSql
 		Get
 			Dim scriptColumns As New List(Of String)
 			For c As Integer = 0 To _dt.Columns.Count - 1
+				' A "]" in a header is doubled, so the name stays one bracketed identifier.
+				Dim columnName As String = _dt.Columns(c).ColumnName.Replace("]", "]]")
 				Select Case _dt.Columns(c).DataType
 					Case GetType(Integer)
-						scriptColumns.Add(String.Format("[{0}] int", _dt.Columns(c).ColumnName))
+						scriptColumns.Add(String.Format("[{0}] int", columnName))
 					Case GetType(Double)
-						scriptColumns.Add(String.Format("[{0}] float", _dt.Columns(c).ColumnName))
+						scriptColumns.Add(String.Format("[{0}] float", columnName))
 					Case GetType(Date)
-						scriptColumns.Add(String.Format("[{0}] datetime", _dt.Columns(c).ColumnName))
+						scriptColumns.Add(String.Format("[{0}] datetime", columnName))
 					Case GetType(String)
-						scriptColumns.Add(String.Format("[{0}] varchar({1})", _dt.Columns(c).ColumnName, _dt.Columns(c).MaxLength))
+						' varchar takes at most 8000 characters; longer text needs varchar(max).
+						scriptColumns.Add(String.Format("[{0}] varchar({1})", columnName, If(_dt.Columns(c).MaxLength > 8000, "max", _dt.Columns(c).MaxLength.ToString())))
 					Case Else
 						Throw New Exception("Unsupported Type")
 				End Select
