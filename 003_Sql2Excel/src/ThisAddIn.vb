@@ -2,16 +2,15 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Namespace Sql2Excel
 Partial Public NotInheritable Class ThisAddIn
-    Private Shadows tp As TaskPane
-    Private Shadows cpt As Microsoft.Office.Tools.CustomTaskPane
-    Private Shadows isInit As Boolean = False
+    Private tp As TaskPane
+    Private ctp As Microsoft.Office.Tools.CustomTaskPane
 
     ''' <summary>
     ''' Makes sure the given window has a pane with this title bound to it; panes for other windows
     ''' are left alone.
     ''' </summary>
     Private Sub InitCtp(wn As Excel.Window)
-        Dim b As Boolean = False
+        Dim hasPane As Boolean = False
         Const gone As String = "The taskpane has been deleted or is otherwise no longer valid."
         ' Walks backwards; panes whose window has closed throw the "gone" COMException and are
         ' skipped instead of being counted.
@@ -20,7 +19,7 @@ Partial Public NotInheritable Class ThisAddIn
                 If Me.CustomTaskPanes.Item(i).Title = "SQL To Excel Task Pane" Then
                     Try
                         ' Matching is by Hwnd because each Excel window gets its own pane.
-                        If CType(CustomTaskPanes(i).Window, Excel.Window).Hwnd = wn.Hwnd Then b = True
+                        If CType(CustomTaskPanes(i).Window, Excel.Window).Hwnd = wn.Hwnd Then hasPane = True
                     Catch ex As System.Runtime.InteropServices.COMException When ex.Message = gone
                     End Try
                 End If
@@ -28,7 +27,7 @@ Partial Public NotInheritable Class ThisAddIn
             End Try
         Next
         ' A new pane starts visible and routes every pane event to the handlers below.
-        If Not b Then
+        If Not hasPane Then
             tp = New TaskPane
             AddHandler tp.MakeTable, AddressOf tp_MakeTable
             AddHandler tp.MakePivot, AddressOf tp_MakePivot
@@ -36,8 +35,8 @@ Partial Public NotInheritable Class ThisAddIn
             AddHandler tp.SaveAsUnique, AddressOf tp_SaveAsUnique
             AddHandler tp.SaveAsCsv, AddressOf tp_SaveAsCsv
             AddHandler tp.ForgetSqlServerName, AddressOf tp_ForgetSqlServerName
-            cpt = Me.CustomTaskPanes.Add(tp, "SQL To Excel Task Pane", wn)
-            cpt.Visible = True
+            ctp = Me.CustomTaskPanes.Add(tp, "SQL To Excel Task Pane", wn)
+            ctp.Visible = True
         End If
     End Sub
 
@@ -46,13 +45,13 @@ Partial Public NotInheritable Class ThisAddIn
         AddHandler Application.WindowActivate, AddressOf WindowActivate
     End Sub
 
-    Private Shadows Sub WorkbookOpen(wb As Excel.Workbook)
+    Private Sub WorkbookOpen(wb As Excel.Workbook)
         For Each wn As Excel.Window In wb.Windows
             InitCtp(wn)
         Next
     End Sub
 
-    Private Shadows Sub WindowActivate(wb As Excel.Workbook, wn As Excel.Window)
+    Private Sub WindowActivate(wb As Excel.Workbook, wn As Excel.Window)
         InitCtp(wn)
     End Sub
 
