@@ -50,14 +50,14 @@ Public Class ExcelToSql
 			Next
 
 			' Add the data for each row to the DataTable.
-			dataArray = CType(_range.Value, Object)
+			dataArray = _range.Value
 			' Range.Value gives a 1-based two-dimensional array, with row 1 as the header.
 			totColumns = dataArray.GetUpperBound(1)
 			totRows = dataArray.GetUpperBound(0)
 			For row = 2 To totRows
 				Dim newRow As DataRow = _dt.NewRow()
 				For column = 1 To totColumns
-					' rely on dattable to set the correct type.
+					' rely on the DataTable to set the correct type.
 					If dataArray(row, column) IsNot Nothing Then
 						' The DataTable converts the cell to the column type. A failed
 						' conversion throws and stops filling at this row.
@@ -85,7 +85,7 @@ Public Class ExcelToSql
 		Dim isDate As Boolean = True
 
 		Dim dataArray As Object(,)
-		dataArray = CType(target.Value, Object)
+		dataArray = target.Value
 		For row As Integer = 2 To dataArray.GetUpperBound(0)
 			Dim cellValue As Integer
 			If Not Int32.TryParse(dataArray(row, columnNumber), cellValue) Then
@@ -144,7 +144,7 @@ Public Class ExcelToSql
 	Private Function MaxStringLength(ByVal target As Microsoft.Office.Interop.Excel.Range, ByVal columnNumber As Integer) As Integer
 
 		Dim dataArray As Object(,)
-		dataArray = CType(target.Value, Object)
+		dataArray = target.Value
 		MaxStringLength = 1
 		Dim rowLength As Integer
 		For row As Integer = 2 To dataArray.GetUpperBound(0)
