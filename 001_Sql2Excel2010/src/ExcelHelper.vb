@@ -10,11 +10,11 @@ Public Class ExcelHelper
 	''' </summary>
 	Sub New()
 		If My.Settings.ConnectionString = "" Then
-			Dim sqlServerConnectionString = InputBox("What SQL Server do you want to use?")
-			If sqlServerConnectionString <> String.Empty Then
+			Dim sqlServerName = InputBox("What SQL Server do you want to use?")
+			If sqlServerName <> String.Empty Then
 				' The answer is used as the server name as typed. The ODBC string uses Windows
 				' authentication, so no password is stored.
-				My.Settings.ConnectionString = String.Format("ODBC;DRIVER=SQL Server;SERVER={0};Trusted_Connection=Yes", sqlServerConnectionString)
+				My.Settings.ConnectionString = String.Format("ODBC;DRIVER=SQL Server;SERVER={0};Trusted_Connection=Yes", sqlServerName)
 				My.Settings.Save()
 			End If
 		End If
