@@ -172,7 +172,7 @@ namespace SqlMgmt.Common
             Name = "Connector";
             StartPosition = FormStartPosition.CenterScreen;
             Text = "Connect to Server";
-            Load += new EventHandler(DBConnector_Load);
+            Load += new EventHandler(Connector_Load);
             panel1.ResumeLayout(false);
             panel1.PerformLayout();
             panelLogin.ResumeLayout(false);
@@ -190,7 +190,7 @@ namespace SqlMgmt.Common
             cb = new SqlConnectionStringBuilder();
         }
 
-        private void DBConnector_Load(object sender, EventArgs e)
+        private void Connector_Load(object sender, EventArgs e)
         {
 
         }
